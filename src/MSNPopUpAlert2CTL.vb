@@ -38,8 +38,8 @@ Public Class MSNPopUpAlert2Ctl
     Public Sub New()
         MyBase.New()
 
-        InitializeComponent()
         InitializeProperties()
+        InitializeComponent()
 
         ' The fixed offsets (title band to y=24, text area from y=28, close button at Width-18)
         ' assume at least 144x64.
@@ -316,7 +316,7 @@ Public Class MSNPopUpAlert2Ctl
 
         Dim r As SizeF = g.MeasureString(Me.Text, f, Width - 12)
         If r.Height > Height - 34 Then
-            r.Height = 34
+            r.Height = Height - 34
         End If
 
         Select Case s.LineAlignment
@@ -665,6 +665,8 @@ Public Class MSNPopUpAlert2Ctl
                     ' a click on an invisible button.
                     If m_ShowCloseButton = True Then
                         RaiseEvent CloseButtonClick(sender, e)
+                        ' A handler may close the form and so dispose this control.
+                        If IsDisposed Then Exit Sub
                     End If
                 End If
                 If CloseButtonState <> 1 Then
