@@ -334,6 +334,10 @@ Public Class MSNPopUpAlert2Ctl
         ' The text starts at y=28, below the 24 px title band and the inner border, with a 6 px
         ' margin on each side.
         g.DrawString(Me.Text, f, b, New Rectangle(6, 28, Width - 12, Height - 34), s)
+        If Underline = True Then f.Dispose()
+        s.Dispose()
+        b.Dispose()
+        g.Dispose()
 
     End Sub
 
@@ -355,12 +359,14 @@ Public Class MSNPopUpAlert2Ctl
         br = New Drawing2D.LinearGradientBrush(New Point(0, 1), New Point(0, 12), FC, Color.White)
         Dim tbg As Graphics = Me.CreateGraphics
         tbg.FillRectangle(br, 2, 2, Width - 4, 11)
+        br.Dispose()
 
         'Draw Bottom Half
         br = New Drawing2D.LinearGradientBrush(New Point(0, 12), New Point(0, 23), Color.White, FC)
         tbg.FillRectangle(br, 2, 13, Width - 4, 11)
 
         br.Dispose()
+        tbg.Dispose()
 
 
         Dim gr As Graphics
@@ -411,6 +417,10 @@ Public Class MSNPopUpAlert2Ctl
             End If
             gr.DrawString(m_TitleText, m_TitleFont, br, New RectangleF(5, (13 - t.Height / 2), (Width - 26) + a, t.Height), s)
         End Try
+        gr.Dispose()
+        br.Dispose()
+        sb.Dispose()
+        s.Dispose()
 
         DrawCloseButton(CloseButtonState)
 
@@ -439,38 +449,50 @@ Public Class MSNPopUpAlert2Ctl
         br = New Drawing2D.LinearGradientBrush(New Point(0, topTriangleHeight + 22), New Point(0, textHeight + topTriangleHeight + 26), Color.White, FC)
         Dim tbg As Graphics = Me.CreateGraphics
         tbg.FillRectangle(br, 3, (topTriangleHeight + 22), (innerWidth), (textHeight + 2))
+        br.Dispose()
 
         br = New Drawing2D.LinearGradientBrush(New Point(0, -topTriangleHeight + 24), New Point(0, (textHeight - topTriangleHeight + 28)), FC, Color.White)
         tbg.FillRectangle(br, 3, 25, (innerWidth), (topTriangleHeight + 2))
+        br.Dispose()
 
         br = New Drawing2D.LinearGradientBrush(New Point(0, topTriangleHeight + 24 + textHeight - 1), New Point(0, textHeight + topTriangleHeight + 24 + textHeight + 1), FC, Color.White)
         tbg.FillRectangle(br, 3, topTriangleHeight + 24 + textHeight, (innerWidth), (topTriangleHeight + 2))
+        br.Dispose()
 
 
         'Draw the borders around the edge of the control
-        tbg.DrawRectangle(New Pen(Me.BackColor), 0, 0, Me.Width - 1, Me.Height - 1)
+        Dim bp As New Pen(Me.BackColor)
+        tbg.DrawRectangle(bp, 0, 0, Me.Width - 1, Me.Height - 1)
+        bp.Dispose()
 
         ' Blends 40% white with 60% BackColor for the light edge. RoyalBlue gives (141,165,237).
-        tbg.DrawLine(New Pen(RGBx(Alpha(255, R, 0.4), Alpha(255, G, 0.4), Alpha(255, B, 0.4))), 0, 0, Me.Width, 0)
-        tbg.DrawLine(New Pen(RGBx(Alpha(255, R, 0.4), Alpha(255, G, 0.4), Alpha(255, B, 0.4))), 0, 0, 0, Me.Height)
+        Dim lp As New Pen(RGBx(Alpha(255, R, 0.4), Alpha(255, G, 0.4), Alpha(255, B, 0.4)))
+        tbg.DrawLine(lp, 0, 0, Me.Width, 0)
+        tbg.DrawLine(lp, 0, 0, 0, Me.Height)
         tbg.DrawRectangle(Pens.White, 1, 1, Me.Width - 3, Me.Height - 3)
 
         'Draw Top Half
         br = New Drawing2D.LinearGradientBrush(New Point(0, 1), New Point(0, 12), FC, Color.White)
+        tbg.Dispose()
         tbg = Me.CreateGraphics
         tbg.FillRectangle(br, 2, 2, Width - 4, 11)
+        br.Dispose()
 
         'Draw Bottom Half
         br = New Drawing2D.LinearGradientBrush(New Point(0, 12), New Point(0, 23), Color.White, FC)
         tbg.FillRectangle(br, 2, 13, Width - 4, 11)
 
         ' The inner border around the body uses 20% white, 80% BackColor.
-        tbg.DrawRectangle(New Pen(RGBx(Alpha(255, R, 0.2), Alpha(255, G, 0.2), Alpha(255, B, 0.2))), 2, 24, Width - 5, Height - 27)
-        tbg.DrawLine(New Pen(RGBx(Alpha(255, R, 0.4), Alpha(255, G, 0.4), Alpha(255, B, 0.4))), 2, Height - 3, Width - 3, Height - 3)
+        Dim ip As New Pen(RGBx(Alpha(255, R, 0.2), Alpha(255, G, 0.2), Alpha(255, B, 0.2)))
+        tbg.DrawRectangle(ip, 2, 24, Width - 5, Height - 27)
+        ip.Dispose()
+        tbg.DrawLine(lp, 2, Height - 3, Width - 3, Height - 3)
 
-        tbg.DrawLine(New Pen(RGBx(Alpha(255, R, 0.4), Alpha(255, G, 0.4), Alpha(255, B, 0.4))), Width - 3, 24, Width - 3, Height - 3)
+        tbg.DrawLine(lp, Width - 3, 24, Width - 3, Height - 3)
+        lp.Dispose()
 
         br.Dispose()
+        tbg.Dispose()
 
     End Sub
 
@@ -490,15 +512,18 @@ Public Class MSNPopUpAlert2Ctl
         ' Repaints the title gradient under the icon so that a transparent image does not
         ' composite over the previous one.
         tbg.FillRectangle(br, 2, 2, 19, 11)
+        br.Dispose()
 
         'Draw Bottom Half
         br = New Drawing2D.LinearGradientBrush(New Point(0, 12), New Point(0, 23), Color.White, FC)
         tbg.FillRectangle(br, 2, 13, 19, 11)
 
         br.Dispose()
+        tbg.Dispose()
 
         Dim gr As Graphics = Me.CreateGraphics
         gr.DrawImage(m_TitleImage, New RectangleF(5, 5, 16, 16))
+        gr.Dispose()
 
     End Sub
 
@@ -521,12 +546,14 @@ Public Class MSNPopUpAlert2Ctl
         ' Clears the button area with the title gradient so the new state's glyph does not stack
         ' on the old one.
         tbg.FillRectangle(br, Width - 18, 2, 16, 11)
+        br.Dispose()
 
         'Draw Bottom Half
         br = New Drawing2D.LinearGradientBrush(New Point(0, 12), New Point(0, 23), Color.White, FC)
         tbg.FillRectangle(br, Width - 18, 13, 16, 11)
 
         br.Dispose()
+        tbg.Dispose()
 
 
         Dim LR As String = Nothing
@@ -547,7 +574,11 @@ Public Class MSNPopUpAlert2Ctl
         Dim gr As Graphics = Me.CreateGraphics
         ' The glyph's position matches the hit area tested in the mouse handlers (x Width-18 to
         ' Width-6, y 7 to 19). Keep them in sync.
-        gr.DrawImageUnscaled(Drawing.Image.FromStream(ABC), New Point(Width - 18, 7))
+        Dim img As Image = Drawing.Image.FromStream(ABC)
+        gr.DrawImageUnscaled(img, New Point(Width - 18, 7))
+        img.Dispose()
+        ABC.Dispose()
+        gr.Dispose()
 
     End Sub
     ''' <summary>

@@ -56,6 +56,23 @@ Public Class AlertTests
         Return Color.FromArgb(Screen(alert).GetPixel(alert.Width - 12, 13).ToArgb())
     End Function
 
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (ByVal name As IntPtr) As IntPtr
+    Private Declare Function XResQueryClientResources Lib "libXRes.so.1" (ByVal display As IntPtr, ByVal xid As IntPtr, ByRef count As Integer, ByRef types As IntPtr) As Integer
+
+    ''' <summary>
+    ''' The number of resources (pictures, GCs, pixmaps...) that the X server holds for this
+    ''' process. Each Graphics from CreateGraphics holds some until it is disposed.
+    ''' </summary>
+    Private Shared Function XResources(ByVal alert As MSNPopUpAlert2Ctl) As Integer
+        Pump()
+        Dim count As Integer, types As IntPtr, total As Integer = 0
+        XResQueryClientResources(XOpenDisplay(IntPtr.Zero), alert.Handle, count, types)
+        For i As Integer = 0 To count - 1
+            total += Runtime.InteropServices.Marshal.ReadInt32(types, i * 16 + 8)
+        Next
+        Return total
+    End Function
+
     Private Shared Function Same(ByVal a As Color, ByVal b As Color) As Boolean
         Return a.R = b.R AndAlso a.G = b.G AndAlso a.B = b.B
     End Function
@@ -77,6 +94,13 @@ Public Class AlertTests
             Next
             Assert.True(dark > 20, "message not painted")
             Assert.True(Same(DefaultGlyph, Glyph(alert)))
+            ' Each paint releases the Graphics it draws with, the icon's included.
+            alert.TitleImage = New Bitmap(16, 16)
+            Dim before As Integer = XResources(alert)
+            For i As Integer = 1 To 20
+                alert.Text = "W" & i
+            Next
+            Assert.InRange(XResources(alert) - before, -5, 5)
         End Using
     End Sub
 
