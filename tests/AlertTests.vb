@@ -61,7 +61,7 @@ Public Class AlertTests
 
     ''' <summary>
     ''' The number of resources (pictures, GCs, pixmaps...) that the X server holds for this
-    ''' process. Each Graphics from CreateGraphics holds some until it is disposed.
+    ''' process. A Graphics from CreateGraphics that fills or draws text holds some until disposed.
     ''' </summary>
     Private Shared Function XResources(ByVal alert As MSNPopUpAlert2Ctl) As Integer
         Pump()
