@@ -597,7 +597,7 @@ Public Class MSNPopUpAlert2Ctl
 
 #Region " Events "
 
-    Private Sub UserControl1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
+    Private Sub MSNPopUpAlert2Ctl_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' Changing Height here raises Resize again. The second pass changes nothing, so the
         ' recursion stops.
         If Height < 64 Then Height = 64
@@ -659,7 +659,7 @@ Public Class MSNPopUpAlert2Ctl
 
     End Sub
 
-    Private Sub UserControl1_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.MouseLeave
+    Private Sub MSNPopUpAlert2Ctl_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.MouseLeave
 
         If CloseButtonState <> 0 Then
             DrawCloseButton(0)
@@ -674,7 +674,7 @@ Public Class MSNPopUpAlert2Ctl
 
     End Sub
 
-    Private Sub UserControl1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
+    Private Sub MSNPopUpAlert2Ctl_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
         If e.X >= Width - 18 And e.X <= Width - 6 Then
             If e.Y >= 7 And e.Y <= 19 Then
                 If CloseButtonState <> 2 Then
@@ -686,7 +686,7 @@ Public Class MSNPopUpAlert2Ctl
         End If
     End Sub
 
-    Private Sub UserControl1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
+    Private Sub MSNPopUpAlert2Ctl_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseUp
         If e.X >= Width - 18 And e.X <= Width - 6 Then
             If e.Y >= 7 And e.Y <= 19 Then
                 ' State 2 is reachable only through a press that began on the button. The click
