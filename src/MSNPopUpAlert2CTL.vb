@@ -556,28 +556,28 @@ Public Class MSNPopUpAlert2Ctl
         tbg.Dispose()
 
 
-        Dim LR As String = Nothing
+        Dim resourceName As String = Nothing
 
         ' Only states 0, 1 and 2 map to an image. The names must match the manifest resource names
         ' exactly.
         If State = 0 Then
-            LR = "iComponentSuite.MSN2-CloseButton-Default.png"
+            resourceName = "iComponentSuite.MSN2-CloseButton-Default.png"
         ElseIf State = 1 Then
-            LR = "iComponentSuite.MSN2-CloseButton-Over.png"
+            resourceName = "iComponentSuite.MSN2-CloseButton-Over.png"
         ElseIf State = 2 Then
-            LR = "iComponentSuite.MSN2-CloseButton-Down.png"
+            resourceName = "iComponentSuite.MSN2-CloseButton-Down.png"
         End If
-        Dim ABC As System.IO.Stream
+        Dim resourceStream As System.IO.Stream
 
-        ABC = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(LR)
+        resourceStream = System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream(resourceName)
 
         Dim gr As Graphics = Me.CreateGraphics
         ' The glyph's position matches the hit area tested in the mouse handlers (x Width-18 to
         ' Width-6, y 7 to 19). Keep them in sync.
-        Dim img As Image = Drawing.Image.FromStream(ABC)
+        Dim img As Image = Drawing.Image.FromStream(resourceStream)
         gr.DrawImageUnscaled(img, New Point(Width - 18, 7))
         img.Dispose()
-        ABC.Dispose()
+        resourceStream.Dispose()
         gr.Dispose()
 
     End Sub
