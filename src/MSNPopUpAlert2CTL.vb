@@ -347,9 +347,9 @@ Public Class MSNPopUpAlert2Ctl
 
 
         Dim R, G, B As Integer 'Create the colors with which to draw on.
-        R = Convert.ToInt32(Me.BackColor.R)
-        G = Convert.ToInt32(Me.BackColor.G)
-        B = Convert.ToInt32(Me.BackColor.B)
+        R = Me.BackColor.R
+        G = Me.BackColor.G
+        B = Me.BackColor.B
         Dim FC As Color
         ' Blends 30% BackColor with 70% white. For the default RoyalBlue (65,105,225) this gives
         ' (198,210,246).
@@ -430,9 +430,9 @@ Public Class MSNPopUpAlert2Ctl
         Dim br As Brush
 
         Dim R, G, B As Integer 'Create the colors with which to draw on.
-        R = Convert.ToInt32(Me.BackColor.R)
-        G = Convert.ToInt32(Me.BackColor.G)
-        B = Convert.ToInt32(Me.BackColor.B)
+        R = Me.BackColor.R
+        G = Me.BackColor.G
+        B = Me.BackColor.B
         Dim FC As Color
         FC = RGBx(Alpha(R, 255, 0.3), Alpha(G, 255, 0.3), Alpha(B, 255, 0.3)) 'Create a faded Color
 
@@ -499,9 +499,9 @@ Public Class MSNPopUpAlert2Ctl
     Private Sub DrawTitleImage()
 
         Dim R, G, B As Integer 'Create the colors with which to draw on.
-        R = Convert.ToInt32(Me.BackColor.R)
-        G = Convert.ToInt32(Me.BackColor.G)
-        B = Convert.ToInt32(Me.BackColor.B)
+        R = Me.BackColor.R
+        G = Me.BackColor.G
+        B = Me.BackColor.B
         Dim FC As Color
         FC = RGBx(Alpha(R, 255, 0.3), Alpha(G, 255, 0.3), Alpha(B, 255, 0.3)) 'Create a faded Color
 
@@ -532,9 +532,9 @@ Public Class MSNPopUpAlert2Ctl
         If Not m_ShowCloseButton Then Exit Sub
 
         Dim R, G, B As Integer 'Create the colors with which to draw on.
-        R = Convert.ToInt32(Me.BackColor.R)
-        G = Convert.ToInt32(Me.BackColor.G)
-        B = Convert.ToInt32(Me.BackColor.B)
+        R = Me.BackColor.R
+        G = Me.BackColor.G
+        B = Me.BackColor.B
         Dim FC As Color
         FC = RGBx(Alpha(R, 255, 0.3), Alpha(G, 255, 0.3), Alpha(B, 255, 0.3)) 'Create a faded Color
 
