@@ -393,7 +393,7 @@ Public Class MSNPopUpAlert2Ctl
 
         ' Equals 16 when the close button is hidden and 0 when it is shown. The title rectangle
         ' then widens into the button's space.
-        Dim a As Object = (16 * (1 - GetBooleanInt(m_ShowCloseButton)))
+        Dim extraWidth As Integer = 16 * (1 - GetBooleanInt(m_ShowCloseButton))
 
         ' A cap of 20 keeps the title inside the band. Centred at y=13, the top is at least 3.
         If t.Height > 20 Then t.Height = 20
@@ -405,17 +405,17 @@ Public Class MSNPopUpAlert2Ctl
             Dim d As Integer = m_TitleImage.Size.Height
             If m_TitleShadow = True Then
                 ' The shadow is the same string offset 1 px right and 1 px down.
-                gr.DrawString(m_TitleText, m_TitleFont, sb, New RectangleF(25, (14 - t.Height / 2), (Width - 45) + a, t.Height), s)
+                gr.DrawString(m_TitleText, m_TitleFont, sb, New RectangleF(25, (14 - t.Height / 2), (Width - 45) + extraWidth, t.Height), s)
             End If
             ' x=24 leaves room for the 16 px icon. Width-45 reserves the right edge for the close
             ' button. Example: width 176 gives 131.
-            gr.DrawString(m_TitleText, m_TitleFont, br, New RectangleF(24, (13 - t.Height / 2), (Width - 45) + a, t.Height), s)
+            gr.DrawString(m_TitleText, m_TitleFont, br, New RectangleF(24, (13 - t.Height / 2), (Width - 45) + extraWidth, t.Height), s)
             DrawTitleImage()
         Catch ex As Exception
             If m_TitleShadow = True Then
-                gr.DrawString(m_TitleText, m_TitleFont, sb, New RectangleF(6, (14 - t.Height / 2), (Width - 26) + a, t.Height), s)
+                gr.DrawString(m_TitleText, m_TitleFont, sb, New RectangleF(6, (14 - t.Height / 2), (Width - 26) + extraWidth, t.Height), s)
             End If
-            gr.DrawString(m_TitleText, m_TitleFont, br, New RectangleF(5, (13 - t.Height / 2), (Width - 26) + a, t.Height), s)
+            gr.DrawString(m_TitleText, m_TitleFont, br, New RectangleF(5, (13 - t.Height / 2), (Width - 26) + extraWidth, t.Height), s)
         End Try
         gr.Dispose()
         br.Dispose()
