@@ -387,8 +387,8 @@ Public Class MSNPopUpAlert2Ctl
         s.LineAlignment = StringAlignment.Center
 
         ' Maps percent to alpha. The default 20 gives 20*255/100 = 51.
-        Dim ua As Integer = m_TitleShadowOpacity * 255 / 100
-        Dim Shadow As Color = Color.FromArgb(ua, m_TitleShadowColor)
+        Dim shadowAlpha As Integer = m_TitleShadowOpacity * 255 / 100
+        Dim Shadow As Color = Color.FromArgb(shadowAlpha, m_TitleShadowColor)
         Dim sb As Brush = New SolidBrush(Shadow)
 
         ' Equals 16 when the close button is hidden and 0 when it is shown. The title rectangle
