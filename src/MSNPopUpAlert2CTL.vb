@@ -634,9 +634,7 @@ Public Class MSNPopUpAlert2Ctl
             End If
         End If
 
-        Dim r As New Point(e.X, e.Y)
-
-        If m_TextPosition.Contains(r) Then
+        If m_TextPosition.Contains(e.Location) Then
             ' m_TextState is True only while the underlined hover is drawn, which prevents a
             ' redraw on every move inside the text.
             If m_TextState = False Then
@@ -717,8 +715,7 @@ Public Class MSNPopUpAlert2Ctl
             End If
         End If
 
-        Dim r As New Point(e.X, e.Y)
-        If m_TextPosition.Contains(r) Then
+        If m_TextPosition.Contains(e.Location) Then
             ' Raised for a release by any mouse button inside the text rectangle, whatever
             ' TextAsHyperlink is set to and wherever the press began.
             RaiseEvent TextClicked(Me, e)
