@@ -436,27 +436,27 @@ Public Class MSNPopUpAlert2Ctl
         Dim FC As Color
         FC = RGBx(Alpha(R, 255, 0.3), Alpha(G, 255, 0.3), Alpha(B, 255, 0.3)) 'Create a faded Color
 
-        Dim innerWidth, innerHeight, textHeight, topTriangleHeight As Integer
+        Dim innerWidth, innerHeight, middleBandHeight, topBandHeight As Integer
         innerWidth = Me.Width - 6
         innerHeight = Me.Height - 28
 
         ' The body is split into quarter, half and quarter bands. Example: Height 120 gives
         ' innerHeight 92, top band 23 and middle band 46.
-        textHeight = innerHeight / 2
-        topTriangleHeight = innerHeight / 4
+        middleBandHeight = innerHeight / 2
+        topBandHeight = innerHeight / 4
 
 
-        br = New Drawing2D.LinearGradientBrush(New Point(0, topTriangleHeight + 22), New Point(0, textHeight + topTriangleHeight + 26), Color.White, FC)
+        br = New Drawing2D.LinearGradientBrush(New Point(0, topBandHeight + 22), New Point(0, middleBandHeight + topBandHeight + 26), Color.White, FC)
         Dim tbg As Graphics = Me.CreateGraphics
-        tbg.FillRectangle(br, 3, (topTriangleHeight + 22), (innerWidth), (textHeight + 2))
+        tbg.FillRectangle(br, 3, (topBandHeight + 22), (innerWidth), (middleBandHeight + 2))
         br.Dispose()
 
-        br = New Drawing2D.LinearGradientBrush(New Point(0, -topTriangleHeight + 24), New Point(0, (textHeight - topTriangleHeight + 28)), FC, Color.White)
-        tbg.FillRectangle(br, 3, 25, (innerWidth), (topTriangleHeight + 2))
+        br = New Drawing2D.LinearGradientBrush(New Point(0, -topBandHeight + 24), New Point(0, (middleBandHeight - topBandHeight + 28)), FC, Color.White)
+        tbg.FillRectangle(br, 3, 25, (innerWidth), (topBandHeight + 2))
         br.Dispose()
 
-        br = New Drawing2D.LinearGradientBrush(New Point(0, topTriangleHeight + 24 + textHeight - 1), New Point(0, textHeight + topTriangleHeight + 24 + textHeight + 1), FC, Color.White)
-        tbg.FillRectangle(br, 3, topTriangleHeight + 24 + textHeight, (innerWidth), (topTriangleHeight + 2))
+        br = New Drawing2D.LinearGradientBrush(New Point(0, topBandHeight + 24 + middleBandHeight - 1), New Point(0, middleBandHeight + topBandHeight + 24 + middleBandHeight + 1), FC, Color.White)
+        tbg.FillRectangle(br, 3, topBandHeight + 24 + middleBandHeight, (innerWidth), (topBandHeight + 2))
         br.Dispose()
 
 
